@@ -212,11 +212,12 @@ Namespace FileUtility
       Catch ex As Exception
         objResult = Nothing
       Finally
-        If oDec IsNot Nothing Then
-          ' CryptoStream.Clear releases the stream's resources.
-          oDec.Clear()
-        End If
         Try
+          If oDec IsNot Nothing Then
+            ' CryptoStream.Clear releases the stream's resources. After a failed decryption it
+            ' throws again, and that is ignored like the Close below.
+            oDec.Clear()
+          End If
           If xmlTr IsNot Nothing Then
             xmlTr.Close()
           Else

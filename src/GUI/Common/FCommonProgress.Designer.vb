@@ -1,4 +1,5 @@
 Namespace GUI.Common
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FCommonProgress
   Inherits System.Windows.Forms.Form
 
