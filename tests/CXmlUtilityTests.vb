@@ -23,16 +23,19 @@ Public Class CXmlUtilityTests
     Assert.Equal(80, loaded(1).Width)
     Assert.Equal(HorizontalAlignment.Right, loaded(1).TextAlign)
     Assert.False(loaded(1).Display)
-    ' As written: Title is not saved, and a loaded compare mode stays String.
+    ' Title is not saved; the compare mode is.
     Assert.Null(loaded(1).Title)
-    Assert.Equal(CListViewControl.EComparerMode.String, loaded(1).CompareMode)
+    Assert.Equal(CListViewControl.EComparerMode.Integer, loaded(1).CompareMode)
   End Sub
 
   <Fact>
   Public Sub SaveAndLoadFromFile_RoundTrip()
     Assert.True(CXmlUtility.Save(fileName, MakeDefines()))
     Assert.Contains("<ColumnName>Count</ColumnName>", File.ReadAllText(fileName))
-    AssertLoaded(CXmlUtility.LoadFromFile(fileName, New CListViewColumnDefineCollection))
+    ' Loading asks only to read, so a file that another reader holds open loads too.
+    Using reader As New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.Read)
+      AssertLoaded(CXmlUtility.LoadFromFile(fileName, New CListViewColumnDefineCollection))
+    End Using
   End Sub
 
   <Fact>
@@ -63,6 +66,8 @@ Public Class CXmlUtilityTests
     Assert.NotNull(CXmlUtility.LoadFromFileWithAES(fileName, type, key))
     ' A key that AES cannot take is refused when saving.
     Assert.False(CXmlUtility.SaveWithAES(fileName, MakeDefines(), "short"))
+    ' So is a file that can't be completed when the stream is closed, as on a full disk.
+    Assert.False(CXmlUtility.SaveWithAES("/dev/full", MakeDefines(), key))
   End Sub
 
 End Class

@@ -34,12 +34,14 @@ Public Class ListViewLibraryTests
     defines(1).Display = False
     Dim copy As CListViewColumnDefineCollection = defines.Copy()
     Assert.NotSame(defines(3), copy(3))
+    Assert.Equal(CListViewControl.EComparerMode.IPAddress, copy(3).CompareMode)
     copy(0).Width = 1
     Assert.Equal(100, defines(0).Width)
 
     Dim displayed As CListViewColumnDefineCollection = defines.GetDisplayColumnDefineCollection()
     Assert.Equal(3, displayed.Count)
     Assert.Equal("Date", displayed(1).ColumnName)
+    Assert.Equal(CListViewControl.EComparerMode.DateTime, displayed(1).CompareMode)
     Assert.Equal(1, displayed(1).OrderIndex)
     Assert.Equal(2, displayed(2).OrderIndex)
   End Sub

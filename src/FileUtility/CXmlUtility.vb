@@ -81,15 +81,15 @@ Namespace FileUtility
         Dim mWriteStream As Stream = CCryptoControl.GetEncryptedStream(_FileName, rijnKey)
         xmlTw = New System.Xml.XmlTextWriter(mWriteStream, System.Text.Encoding.UTF8)
         mSerializer.Serialize(xmlTw, _target)
+        ' Closing the XmlTextWriter also closes the encrypted stream it wraps, which completes the
+        ' file; a failure here returns False.
+        xmlTw.Close()
         Return True
       Catch ex As Exception
         Return False
       Finally
         Try
           If xmlTw IsNot Nothing Then
-            ' Closing the XmlTextWriter also closes the encrypted stream it wraps. The file is
-            ' complete only after this step, which runs after True has already been chosen as the
-            ' result.
             xmlTw.Close()
           End If
         Catch ex As Exception
@@ -141,7 +141,7 @@ Namespace FileUtility
       Dim sr As FileStream
       Try
         mSerializer = GetSerializer(_target.GetType)
-        sr = New FileStream(_FileName, FileMode.Open)
+        sr = New FileStream(_FileName, FileMode.Open, FileAccess.Read)
         ' Deserialization returns a new object. The passed _target only supplies the type and is
         ' not filled in.
         _target = mSerializer.Deserialize(sr)

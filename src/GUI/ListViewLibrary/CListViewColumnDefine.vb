@@ -99,16 +99,12 @@ Public Class CListViewColumnDefine
         End Set
     End Property
 
-    ''' <summary>
-    ''' Only the constructor sets the compare mode. The setter discards its value, so XML loading
-    ''' leaves the mode at String.
-    ''' </summary>
     Public Property CompareMode() As CListViewControl.EComparerMode
         Get
             Return m_CompareMode
         End Get
         Set(ByVal value As CListViewControl.EComparerMode)
-            '無視
+            m_CompareMode = value
         End Set
     End Property
 

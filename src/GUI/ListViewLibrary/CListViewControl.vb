@@ -223,10 +223,10 @@ Public Class CListViewControl
                 Exit Select
         End Select
 
-        ' The direction is read from the definition at the clamped index.
-        If m_ListViewColumnDefineCollection(columnIndex).CurrentSortOrder = SortOrder.Descending Then
+        ' The direction is read from the definition that SortColumn set, not the clamped index.
+        If m_ListViewColumnDefineCollection(myColumn).CurrentSortOrder = SortOrder.Descending Then
             returnVal *= -1
-        ElseIf m_ListViewColumnDefineCollection(columnIndex).CurrentSortOrder = SortOrder.None Then
+        ElseIf m_ListViewColumnDefineCollection(myColumn).CurrentSortOrder = SortOrder.None Then
             returnVal = 0
         End If
 
