@@ -125,7 +125,6 @@ Public Class CListViewControl
         End Set
     End Property
 
-#Disable Warning BC42105, BC42106
 
     ''' <summary>
     ''' The getter returns a fresh copy. The setter replaces all modes, and every element must be an
@@ -150,7 +149,6 @@ Public Class CListViewControl
             Next
         End Set
     End Property
-#Enable Warning BC42105, BC42106
 
     ''' <summary>
     ''' column is used directly as both the definition index and the SubItems index.
@@ -191,7 +189,6 @@ Public Class CListViewControl
         Next
     End Function
 
-#Disable Warning
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
         Dim returnVal As Integer = 0
         Dim mode As EComparerMode
@@ -232,7 +229,6 @@ Public Class CListViewControl
 
         Return returnVal
     End Function
-#Enable Warning
 
     Private Function FormatIp(ByVal _ip As String) As String
         Dim key() As String = _ip.Split(New Char() {"."c})
