@@ -59,17 +59,13 @@ Namespace GUI.ListViewLibrary
             Select Case mode
                 Case EComparerMode.String
                     returnVal = String.Compare(l1.SubItems(myColumn).Text, l2.SubItems(myColumn).Text)
-                    Exit Select
                 Case EComparerMode.Integer
                     ' Both texts must parse as Integer, otherwise Parse throws during the sort.
                     returnVal = Integer.Parse(l1.SubItems(myColumn).Text) - Integer.Parse(l2.SubItems(myColumn).Text)
-                    Exit Select
                 Case EComparerMode.DateTime
                     returnVal = DateTime.Compare(DateTime.Parse(l1.SubItems(myColumn).Text), DateTime.Parse(l2.SubItems(myColumn).Text))
-                    Exit Select
                 Case EComparerMode.IPAddress
                     returnVal = String.Compare(FormatIp(l1.SubItems(myColumn).Text), FormatIp(l2.SubItems(myColumn).Text))
-                    Exit Select
             End Select
 
             If myOrder = SortOrder.Descending Then

@@ -208,16 +208,12 @@ Public Class CListViewControl
         Select Case mode
             Case EComparerMode.String
                 returnVal = String.Compare(l1.SubItems(columnIndex).Text, l2.SubItems(columnIndex).Text)
-                Exit Select
             Case EComparerMode.Integer
                 returnVal = Integer.Parse(l1.SubItems(columnIndex).Text) - Integer.Parse(l2.SubItems(columnIndex).Text)
-                Exit Select
             Case EComparerMode.DateTime
                 returnVal = DateTime.Compare(DateTime.Parse(l1.SubItems(columnIndex).Text), DateTime.Parse(l2.SubItems(columnIndex).Text))
-                Exit Select
             Case EComparerMode.IPAddress
                 returnVal = String.Compare(FormatIp(l1.SubItems(columnIndex).Text), FormatIp(l2.SubItems(columnIndex).Text))
-                Exit Select
         End Select
 
         ' The direction is read from the definition that SortColumn set, not the clamped index.
