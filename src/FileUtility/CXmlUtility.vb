@@ -183,7 +183,6 @@ Namespace FileUtility
     ''' <param name="rijnKey">AES複合化用キー</param>
     Public Overloads Shared Function LoadFromFileWithAES(ByVal _FileName As String, ByVal _targetType As System.Type, ByVal rijnKey As Byte(), Optional ByVal sRootNameSpace As String = "") As Object
       Dim xmlTr As XmlTextReader
-      Dim objtemp As Object
       Dim objResult As Object
 
       If _FileName Is Nothing OrElse _FileName.Equals("") Then
@@ -203,12 +202,11 @@ Namespace FileUtility
         xmlTr = New XmlTextReader(oDec)
         ' External DTDs and entities referenced by the file are not fetched while reading.
         xmlTr.XmlResolver = Nothing
-        ' If the root element does not match the serializer, objtemp stays Nothing and Nothing is
+        ' If the root element does not match the serializer, objResult stays Nothing and Nothing is
         ' returned. Any exception while decrypting or parsing also yields Nothing.
         If oSerializer.CanDeserialize(xmlTr) = True Then
-          objtemp = oSerializer.Deserialize(xmlTr)
+          objResult = oSerializer.Deserialize(xmlTr)
         End If
-        objResult = objtemp
       Catch ex As Exception
         objResult = Nothing
       Finally
@@ -220,7 +218,6 @@ Namespace FileUtility
           End If
           If xmlTr IsNot Nothing Then
             xmlTr.Close()
-          Else
           End If
         Catch ex As Exception
           '無視
